@@ -80,12 +80,31 @@ Namespace DevExpress.XtraGrid.Columns
     End Class
 
     Public Class GridColumn
+        Private _width As Integer = 75
+
         Public Property Name As String = ""
         Public Property FieldName As String = ""
         Public Property Caption As String = ""
         Public Property Visible As Boolean
         Public Property VisibleIndex As Integer = -1
-        Public Property Width As Integer = 75
+
+        ''' <summary>
+        ''' A new width also applies to the column as shown.
+        ''' </summary>
+        Public Property Width As Integer
+            Get
+                Return _width
+            End Get
+            Set(ByVal value As Integer)
+                _width = value
+                Dim view = TryCast(Me.View, GridView)
+                If view IsNot Nothing AndAlso view.GridControl IsNot Nothing Then
+                    For Each shown As DataGridViewColumn In view.GridControl.Table.Columns
+                        If shown.Tag Is Me Then shown.Width = value
+                    Next
+                End If
+            End Set
+        End Property
         Public Property ColumnEdit As RepositoryItem
         Public Property ShowButtonMode As ShowButtonModeEnum
         Public ReadOnly Property OptionsColumn As New OptionsColumn
