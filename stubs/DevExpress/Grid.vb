@@ -295,8 +295,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
             AddHandler table.UserAddedRow, AddressOf Table_UserAddedRow
             AddHandler table.CurrentCellChanged, AddressOf Table_CurrentCellChanged
             AddHandler table.CellPainting, AddressOf Table_CellPainting
-            AddHandler table.CellFormatting, AddressOf Table_CellFormatting
             AddHandler table.EditingControlShowing, AddressOf Table_EditingControlShowing
+            AddHandler table.CellBeginEdit, AddressOf Table_CellBeginEdit
             AddHandler table.DataError, Sub(s, e) e.ThrowException = False
         End Sub
 
@@ -312,14 +312,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             table.AllowUserToAddRows = (OptionsBehavior.AllowAddRows = Utils.DefaultBoolean.True)
             If Appearance.HeaderPanel.Options.UseFont Then table.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.Font
             For Each column In Columns.Where(Function(c) c.Visible).OrderBy(Function(c) c.VisibleIndex)
-                Dim lookUp = TryCast(column.ColumnEdit, RepositoryItemLookUpEdit)
-                Dim shown As DataGridViewColumn
-                If lookUp IsNot Nothing Then
-                    shown = New DataGridViewComboBoxColumn With {.DataSource = lookUp.DataSource,
-                        .ValueMember = lookUp.ValueMember, .DisplayMember = lookUp.DisplayMember}
-                Else
-                    shown = New DataGridViewTextBoxColumn()
-                End If
+                Dim shown As New DataGridViewTextBoxColumn()
                 shown.HeaderText = If(column.Caption = "", column.FieldName, column.Caption)
                 shown.Width = column.Width
                 shown.ReadOnly = column.OptionsColumn.ReadOnly
@@ -340,13 +333,29 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Next
             _rows = items.ToList()
             For Each item In _rows
-                table.Rows.Add(table.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) GetValue(item, CType(c.Tag, GridColumn).FieldName)).ToArray())
+                table.Rows.Add(table.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) CellValue(CType(c.Tag, GridColumn), item)).ToArray())
             Next
             _refreshing = False
         End Sub
 
         Private Shared Function GetValue(ByVal item As Object, ByVal fieldName As String) As Object
             Return TypeDescriptor.GetProperties(item)(fieldName).GetValue(item)
+        End Function
+
+        Private Shared Function LookUpItems(ByVal lookUp As RepositoryItemLookUpEdit) As IEnumerable(Of Object)
+            Return If(TryCast(lookUp.DataSource, IEnumerable), New Object() {}).Cast(Of Object)()
+        End Function
+
+        ''' <summary>
+        ''' What a cell shows: a look-up column shows the DisplayMember of the DataSource item whose
+        ''' ValueMember equals the value, or NullText when none does.
+        ''' </summary>
+        Private Shared Function CellValue(ByVal column As GridColumn, ByVal item As Object) As Object
+            Dim value = GetValue(item, column.FieldName)
+            Dim lookUp = TryCast(column.ColumnEdit, RepositoryItemLookUpEdit)
+            If lookUp Is Nothing Then Return value
+            Dim match = LookUpItems(lookUp).FirstOrDefault(Function(entry) Equals(GetValue(entry, lookUp.ValueMember), value))
+            Return If(match Is Nothing, lookUp.NullText, GetValue(match, lookUp.DisplayMember))
         End Function
 
         Private Sub Table_UserAddedRow(ByVal sender As Object, ByVal e As DataGridViewRowEventArgs)
@@ -361,6 +370,11 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Dim column = CType(GridControl.Table.Columns(e.ColumnIndex).Tag, GridColumn)
             Dim item = _rows(e.RowIndex)
             Dim value = GridControl.Table.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+            Dim lookUp = TryCast(column.ColumnEdit, RepositoryItemLookUpEdit)
+            If lookUp IsNot Nothing Then
+                Dim match = LookUpItems(lookUp).FirstOrDefault(Function(entry) Equals(GetValue(entry, lookUp.DisplayMember), value))
+                value = If(match Is Nothing, Nothing, GetValue(match, lookUp.ValueMember))
+            End If
             Dim target = TypeDescriptor.GetProperties(item)(column.FieldName)
             Dim targetType = If(Nullable.GetUnderlyingType(target.PropertyType), target.PropertyType)
             If value Is Nothing OrElse TypeOf value Is DBNull OrElse (TypeOf value Is String AndAlso value = "" AndAlso targetType IsNot GetType(String)) Then
@@ -400,15 +414,22 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Sub
 
         ''' <summary>
-        ''' A look-up cell shows its item's DisplayMember, or NullText when no item has its value.
+        ''' A look-up cell is edited in a drop-down list of its DataSource items' DisplayMember.
         ''' </summary>
-        Private Sub Table_CellFormatting(ByVal sender As Object, ByVal e As DataGridViewCellFormattingEventArgs)
-            If e.RowIndex < 0 Then Return
-            Dim lookUp = TryCast(CType(GridControl.Table.Columns(e.ColumnIndex).Tag, GridColumn).ColumnEdit, RepositoryItemLookUpEdit)
+        Private Sub Table_CellBeginEdit(ByVal sender As Object, ByVal e As DataGridViewCellCancelEventArgs)
+            Dim table = GridControl.Table
+            Dim lookUp = TryCast(CType(table.Columns(e.ColumnIndex).Tag, GridColumn).ColumnEdit, RepositoryItemLookUpEdit)
             If lookUp Is Nothing Then Return
-            Dim match = If(TryCast(lookUp.DataSource, IEnumerable), New Object() {}).Cast(Of Object)().FirstOrDefault(Function(item) Equals(GetValue(item, lookUp.ValueMember), e.Value))
-            e.Value = If(match Is Nothing, lookUp.NullText, GetValue(match, lookUp.DisplayMember))
-            e.FormattingApplied = True
+            e.Cancel = True
+            Dim cell = table.Rows(e.RowIndex).Cells(e.ColumnIndex)
+            Dim list As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Bounds = table.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False)}
+            list.Items.AddRange(LookUpItems(lookUp).Select(Function(entry) GetValue(entry, lookUp.DisplayMember)).ToArray())
+            list.SelectedItem = cell.Value
+            AddHandler list.SelectionChangeCommitted, Sub() cell.Value = list.SelectedItem
+            AddHandler list.LostFocus, Sub() list.Dispose()
+            table.Controls.Add(list)
+            list.Focus()
+            list.DroppedDown = True
         End Sub
 
         ''' <summary>
