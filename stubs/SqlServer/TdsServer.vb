@@ -97,7 +97,7 @@ Public Class TdsServer
                             End If
                         Case 1
                             SkipAllHeaders(r)
-                            RunBatch(Encoding.Unicode.GetString(r.ReadBytes(payload.Length)), session, reply)
+                            RunBatch(Encoding.Unicode.GetString(r.ReadBytes(payload.Length)), reply)
                         Case 3
                             SkipAllHeaders(r)
                             RunRpc(r, session, reply)
@@ -215,7 +215,7 @@ Public Class TdsServer
     ''' <summary>
     ''' Runs the one SQL text the add-on sends: a read of an extended property.
     ''' </summary>
-    Private Sub RunBatch(ByVal sql As String, ByVal session As Session, ByVal reply As TokenWriter)
+    Private Sub RunBatch(ByVal sql As String, ByVal reply As TokenWriter)
         Dim match = Regex.Match(sql, "fn_listextendedproperty\s*\(\s*'([^']*)'", RegexOptions.IgnoreCase)
         Try
             If Not match.Success Then Throw New SqlError(102, 15, "Incorrect syntax: the stand-in runs only fn_listextendedproperty reads.")
