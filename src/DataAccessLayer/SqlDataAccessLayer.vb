@@ -59,8 +59,15 @@ Public Class SqlDataAccessLayer
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A parameter of that name already on the command takes the new value.
+    ''' </summary>
     Public Sub AddParameter(ByVal name As String, ByVal value As Object)
-        _command.Parameters.AddWithValue(name, value)
+        If _command.Parameters.Contains(name) Then
+            _command.Parameters(name).Value = value
+        Else
+            _command.Parameters.AddWithValue(name, value)
+        End If
     End Sub
 
     Public Sub BeginTransaction()

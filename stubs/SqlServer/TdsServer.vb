@@ -55,6 +55,7 @@ Public Class TdsServer
                     Loop
                 Catch ex As SocketException
                 Catch ex As ObjectDisposedException
+                Catch ex As InvalidOperationException
                 End Try
             End Sub) With {.IsBackground = True}
         accept.Start()
@@ -237,8 +238,10 @@ Public Class TdsServer
         r.ReadUInt16()
         Try
             Dim parameters As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+            Dim named As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             While r.BaseStream.Position < r.BaseStream.Length
                 Dim parameterName = Encoding.Unicode.GetString(r.ReadBytes(r.ReadByte() * 2))
+                If Not named.Add(parameterName) Then Throw New SqlError(8143, 16, "Parameter '" & parameterName & "' was supplied multiple times.")
                 Dim flags = r.ReadByte()
                 Dim value = ReadValue(r)
                 ' A parameter sent with the default flag was given no value.

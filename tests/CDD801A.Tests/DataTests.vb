@@ -136,13 +136,14 @@ Public Class DataTests
             Assert.Equal(7, childFields.Count)
             Assert.DoesNotContain("Allergies", childFields)
 
-            Dim message = UDFBuilder.BuildAndInsertMissingUDFS(New List(Of String) From {"CDD-TypeOfCare", "CDD-Race"}, SharedObjects.ChildUDFTid)
+            Dim message = UDFBuilder.BuildAndInsertMissingUDFS(New List(Of String) From {"CDD-TypeOfCare", "CDD-QRISCode", "CDD-Race"}, SharedObjects.ChildUDFTid)
             Assert.StartsWith("Attempt to insert CDD-Race has failed.  Error Message: Violation of UNIQUE KEY", message)
             Assert.Equal(1, message.Split({"Attempt to insert"}, StringSplitOptions.None).Length - 1)
             childFields.Clear()
             MiscCollections.Load801UDFByTypeID(SharedObjects.ChildUDFTid, childFields)
             Assert.Contains("CDD-TypeOfCare", childFields)
-            Assert.Equal(8, childFields.Count)
+            Assert.Contains("CDD-QRISCode", childFields)
+            Assert.Equal(9, childFields.Count)
         End Using
     End Sub
 
