@@ -19,6 +19,8 @@ Public Class FrmStateMedianIncome
             If (result = DialogResult.Yes) Then
                 ' Saves in place; the handler ignores sender and e, so passing Nothing is fine.
                 BtnSave_Click(Nothing, Nothing)
+                ' A failed save leaves Save enabled, so the form stays open with the edits.
+                e.Cancel = BtnSave.Enabled
             ElseIf (result = DialogResult.Cancel) Then
                 e.Cancel = True
             End If

@@ -352,10 +352,9 @@ Namespace Data
                 message = message & "Accreditation Status  must be 0,1,2,3,4,9." & Environment.NewLine
             End If
 
-            ' TypeOfChildCare must hold integer text before Validate runs, because CInt throws on
-            ' "" or letters instead of adding a message. The value is compared as a number, so
+            ' Blank or non-numeric text fails the rule. The value is compared as a number, so
             ' "02" and "2" are both accepted.
-            If Not TypeOfCareCodeList.Contains(CInt(Me.TypeOfChildCare)) Then
+            If Not IsNumeric(Me.TypeOfChildCare) OrElse Not TypeOfCareCodeList.Contains(CInt(Me.TypeOfChildCare)) Then
                 message = message & "Type of Child Care must be 02,03,04,05,06,07,08,11)." & Environment.NewLine
             End If
 

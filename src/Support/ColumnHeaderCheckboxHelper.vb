@@ -62,19 +62,21 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
         checkBox.Size = New Size(19, 19)
         checkBox.BringToFront()
 
-        ' The key joins the form, grid and column names. Same-named grids on same-named forms
-        ' share one entry, and only the first CheckEdit registered under a key is kept.
-        Dim key As String = gv.TopLevelControl.Name & gv.Name & targetColumn.Name
+        ' The key joins the form and grid names, the grid instance and the column name, so open
+        ' instances of one form keep their own entries. Only the first CheckEdit registered under a
+        ' key is kept.
+        Dim key As String = gv.TopLevelControl.Name & gv.Name & gv.GetHashCode() & targetColumn.Name
         ' Associate the gridcolumn with the actual check edit
         If Not _checkEditDictionary.ContainsKey(key) Then
-            ' Register for the column's custom draw event
+            ' Register for the column's custom draw event, once per view
+            RemoveHandler DirectCast(targetColumn.View, GridView).CustomDrawColumnHeader, AddressOf Generic_CustomDrawColumnHeader
             AddHandler DirectCast(targetColumn.View, GridView).CustomDrawColumnHeader, AddressOf Generic_CustomDrawColumnHeader
 
             ' Store these in a dictionary for post drawing
             _checkEditDictionary.Add(key, checkBox)
         End If
 
-        Dim gridkey As String = gv.TopLevelControl.Name & gv.Name
+        Dim gridkey As String = gv.TopLevelControl.Name & gv.Name & gv.GetHashCode()
         ' Subscribes to HandleDestroyed once per grid. Later columns on the same grid only add
         ' their key to its list.
         If Not _gridColumnKeys.ContainsKey(gridkey) Then
@@ -95,10 +97,10 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
         End If
 
         ' Must build the key exactly as SetupCheckAllGridColumnHeader does, or the lookup misses.
-        Dim key As String = DirectCast(e.Column.View, BaseView).GridControl.TopLevelControl.Name & DirectCast(e.Column.View, BaseView).GridControl.Name & e.Column.Name
+        Dim key As String = DirectCast(e.Column.View, BaseView).GridControl.TopLevelControl.Name & DirectCast(e.Column.View, BaseView).GridControl.Name & DirectCast(e.Column.View, BaseView).GridControl.GetHashCode() & e.Column.Name
 
         ' Find the correct check box
-        If _checkEditDictionary.ContainsKey(key) Then
+        If _checkEditDictionary IsNot Nothing AndAlso _checkEditDictionary.ContainsKey(key) Then
             ' Track the height & width
             Dim checkEdit As CheckEdit = _checkEditDictionary(key)
             Dim checkBoxRect As Size
@@ -122,12 +124,14 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
 
         Dim gv As GridControl = DirectCast(sender, GridControl)
 
-        Dim key As String = gv.TopLevelControl.Name & gv.Name
+        Dim key As String = gv.TopLevelControl.Name & gv.Name & gv.GetHashCode()
         ' Is this grid one of our santioned keys?
         If _gridColumnKeys.ContainsKey(key) Then
 
-            ' Reset the gridview so our custom drawing doesn't happen again
-            RemoveHandler DirectCast(gv.Views(0), GridView).CustomDrawColumnHeader, AddressOf Generic_CustomDrawColumnHeader
+            ' Reset the grid's views so our custom drawing doesn't happen again
+            For Each view As BaseView In gv.Views
+                If TypeOf view Is GridView Then RemoveHandler DirectCast(view, GridView).CustomDrawColumnHeader, AddressOf Generic_CustomDrawColumnHeader
+            Next
 
             ' Unhook our event so we don't get called again when the view is destroyed twice.
             RemoveHandler gv.HandleDestroyed, AddressOf Generic_HandleDestroyed

@@ -36,6 +36,7 @@ Public Class RulesTests
         record.ProgramCode1 = ""
         record.ProgramCode2 = "AB"
         record.QRISParticipation = 2
+        record.TypeOfChildCare = ""
         record.FamilyStartDate = Support.Constants.NULLDATE
         record.Validate()
 
@@ -45,7 +46,7 @@ Public Class RulesTests
                               "Family Size must be in range 1-12.", "The monthly must be in range 0 and 9999.",
                               "Child is English Learner must be Y, N or blank.", "Program Code 1 is required",
                               "Program code 2 cannot be used if Program Code 1 is blank.", "QRIS Participation must be 0,1,7,8.",
-                              "Family Start Date is required"}
+                              "Family Start Date is required", "Type of Child Care must be"}
             Assert.Contains(expected, record.ValidateMesssage)
         Next
         Assert.DoesNotContain("Either FICN", record.ValidateMesssage)

@@ -31,6 +31,22 @@ Public Class ScreenTests
         Return form
     End Function
 
+    ''' <summary>
+    ''' Runs action while a timer answers each message box: the unsaved-changes question with
+    ''' answer, any other with OK.
+    ''' </summary>
+    Private Shared Sub AnswerMessages(ByVal answer As DialogResult, ByVal action As Action)
+        Using timer As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                           box.DialogResult = If(box.Text = "Unsaved Changes", answer, DialogResult.OK)
+                                       Next
+                                   End Sub
+            timer.Start()
+            action()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub IncomeScreenListsEditsAndSaves()
         Using New StandIn()
@@ -56,7 +72,18 @@ Public Class ScreenTests
                 form.BtnSave.PerformClick()
                 Assert.False(form.BtnSave.Enabled)
                 Assert.Equal("4321", ExtraDataCollections.GetExtrasDataRecords()("3").Data1)
-                form.Close()
+
+                ' A new row has no family size, so its save fails: Yes on closing keeps the screen
+                ' open with the edit, and No closes it.
+                rows.CurrentCell = rows.Rows(12).Cells(1)
+                rows.BeginEdit(True)
+                rows.EditingControl.Text = "1000"
+                rows.EndEdit()
+                AnswerMessages(DialogResult.Yes, AddressOf form.Close)
+                Assert.True(form.Visible)
+                Assert.True(form.BtnSave.Enabled)
+                AnswerMessages(DialogResult.No, AddressOf form.Close)
+                Assert.False(form.Visible)
             End Using
         End Using
     End Sub
@@ -80,6 +107,23 @@ Public Class ScreenTests
                 form.Close()
             End Using
         Next
+
+        ' Two open instances of one form keep their own boxes, and closing one keeps the other's.
+        Dim records As New BindingList(Of ChildRecord) From {New ChildRecord()}
+        Dim firstColumn As New GridColumn With {.Name = "colSubmit", .FieldName = "Submit"}
+        Dim secondColumn As New GridColumn With {.Name = "colSubmit", .FieldName = "Submit"}
+        Dim first As GridControl = Nothing, second As GridControl = Nothing
+        Using firstForm = GridForm(firstColumn, records, first), secondForm = GridForm(secondColumn, records, second)
+            Support.ColumnHeaderCheckboxHelper.SetupCheckAllGridColumnHeader(New CheckEdit(), firstColumn)
+            Dim box As New CheckEdit()
+            Support.ColumnHeaderCheckboxHelper.SetupCheckAllGridColumnHeader(box, secondColumn)
+            firstForm.Close()
+            second.Refresh()
+            Application.DoEvents()
+            Dim header = Table(second).GetCellDisplayRectangle(0, -1, False)
+            Assert.Equal(header.Left + (header.Width - box.GetViewInfo().CheckInfo.GlyphRect.Width) \ 2 - 2, box.Left)
+            secondForm.Close()
+        End Using
     End Sub
 
     <Fact>
