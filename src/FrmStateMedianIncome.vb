@@ -116,7 +116,7 @@ Public Class FrmStateMedianIncome
             bl = New BindingList(Of ExtraData)
 
             For Each kvp As KeyValuePair(Of String, ExtraData) In SharedObjects.ExtraDataDictionary
-                If kvp.Value.RecordType = 2 Then
+                If kvp.Value.RecordType = SharedObjects.RecType.IncomeData Then
                     ' Bind a clone so grid edits leave the shared dictionary untouched until a
                     ' save reloads it.
                     Dim rec As Data.ExtraData = kvp.Value.CloneExtraData

@@ -79,7 +79,7 @@ Namespace Data
         ''' 1900-01-01 marks a date as not entered. Validate treats any date whose year is 1900 as
         ''' missing.
         ''' </summary>
-        Public Property FamilyStartDate As Date = #01/01/1900#
+        Public Property FamilyStartDate As Date = Support.Constants.NULLDATE
 
         Public Property ChildLastName As String = ""
 
@@ -101,7 +101,7 @@ Namespace Data
 
         Public Property ChildGender As String = ""
 
-        Public Property ChildDOB As Date = #01/01/1900#
+        Public Property ChildDOB As Date = Support.Constants.NULLDATE
 
         Public Property ChildHasIEP As String = ""
 
@@ -109,7 +109,7 @@ Namespace Data
 
         Public Property ChildIsEnglishLearner As String = ""
 
-        Public Property ChildStartDate As Date = #01/01/1900#
+        Public Property ChildStartDate As Date = Support.Constants.NULLDATE
 
         Public Property ChildIsPartTimeCare As String = ""
 
@@ -136,7 +136,7 @@ Namespace Data
 
         Public Property ProgramCode3 As String = ""
 
-        Public Property ServiceDate As Date = #01/01/1900#
+        Public Property ServiceDate As Date = Support.Constants.NULLDATE
 
         Public Property ValidRecord As Boolean
 

@@ -8,7 +8,7 @@ Public Class ExtraDataCollections
             pvDataAccessLayer.CreateConnection(DatabaseHelper.GetConnectionString, Nothing)
 
             pvDataAccessLayer.Query = "G_ExtrasData_GetInfoByExtraId"
-            pvDataAccessLayer.AddParameter("@ExtraID", 80)
+            pvDataAccessLayer.AddParameter("@ExtraID", Support.Constants.EXTRA_ID)
 
             Using pvDataTable As DataTable = pvDataAccessLayer.ExecuteDataTable
                 ' A missing table yields only the default entries added below.
@@ -41,7 +41,7 @@ Public Class ExtraDataCollections
         For Each aBasekey As String In SharedObjects.BaseExtraDataFields
             If Not aExtraDataRecords.ContainsKey(aBasekey) Then
                 Dim aExtraData As New ExtraData
-                aExtraData.ExtraID = 80
+                aExtraData.ExtraID = Support.Constants.EXTRA_ID
                 aExtraData.Data1 = ""
                 aExtraData.Data2 = ""
                 aExtraData.IsDirty = True
@@ -50,104 +50,104 @@ Public Class ExtraDataCollections
 
                     Case "ProviderVendor"
                         aExtraData.KeyValue = "ProviderVendor"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "ProviderCode"
                         aExtraData.KeyValue = "ProviderCode"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "ProviderFIPS"
                         aExtraData.KeyValue = "ProviderFIPS"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "ProviderFEINSSN"
                         aExtraData.KeyValue = "ProviderFEINSSN"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "ProviderZipCode"
                         aExtraData.KeyValue = "ProviderZipCode"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "ClientFIPS"
                         aExtraData.KeyValue = "ClientFIPS"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "ProviderTypeOfCare"
                         aExtraData.KeyValue = "ProviderTypeOfCare"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "FTEInMinutes"
                         aExtraData.KeyValue = "FTEInMinutes"
                         aExtraData.Data1 = "240"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "TrackingCategoryID"
                         aExtraData.KeyValue = "TrackingCategoryID"
                         aExtraData.Data1 = "-1"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "TrackingItemID"
                         aExtraData.KeyValue = "TrackingItemID"
                         aExtraData.Data1 = "-1"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "QRISID"
                         aExtraData.KeyValue = "QRISID"
                         aExtraData.Data1 = "-1"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "AccreditationID"
                         aExtraData.KeyValue = "AccreditationID"
                         aExtraData.Data1 = "-1"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "UseZalnevelID"
                         aExtraData.KeyValue = "UseZalnevelID"
                         aExtraData.Data1 = "F"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
                     Case "DefaultPath"
                         aExtraData.KeyValue = "DefaultPath"
-                        aExtraData.RecordType = 1
+                        aExtraData.RecordType = SharedObjects.RecType.ProviderData
 
                     ' Keys "1" to "12" are RecordType 2 rows with the whole-number defaults below
                     ' in Data1. Provider fields above are RecordType 1.
                     Case "1"
                         aExtraData.KeyValue = "1"
                         aExtraData.Data1 = "3283"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "2"
                         aExtraData.KeyValue = "2"
                         aExtraData.Data1 = "3283"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "3"
                         aExtraData.KeyValue = "3"
                         aExtraData.Data1 = "3518"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "4"
                         aExtraData.KeyValue = "4"
                         aExtraData.Data1 = "3908"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "5"
                         aExtraData.KeyValue = "5"
                         aExtraData.Data1 = "4534"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "6"
                         aExtraData.KeyValue = "6"
                         aExtraData.Data1 = "5159"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "7"
                         aExtraData.KeyValue = "7"
                         aExtraData.Data1 = "5276"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "8"
                         aExtraData.KeyValue = "8"
                         aExtraData.Data1 = "5394"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "9"
                         aExtraData.KeyValue = "9"
                         aExtraData.Data1 = "5511"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "10"
                         aExtraData.KeyValue = "10"
                         aExtraData.Data1 = "5628"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "11"
                         aExtraData.KeyValue = "11"
                         aExtraData.Data1 = "5745"
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
                     Case "12"
                         aExtraData.KeyValue = "12"
                         aExtraData.Data1 = "5863"
 
-                        aExtraData.RecordType = 2
+                        aExtraData.RecordType = SharedObjects.RecType.IncomeData
 
                 End Select
 
