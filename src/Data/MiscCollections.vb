@@ -116,7 +116,7 @@ Namespace Data
                     dal.Query = "G_TrackingCategories_GetInfo"
                     Using dt2 As DataTable = dal.ExecuteDataTable()
                         If dt2 IsNot Nothing Then
-                            Dim key As String
+                            Dim key As Integer
                             Dim newCategoryItem As TrackingCategory
                             For i As Integer = 0 To dt2.Rows.Count - 1
                                 ' Only categories whose TrackingExTID matches the Child type found
@@ -124,8 +124,8 @@ Namespace Data
                                 If trackExTId = CType(dt2.Rows(i)("TrackingExTID"), Integer) Then
                                     key = CType(dt2.Rows(i)("TrackingCategoryID"), Integer)
 
-                                    newCategoryItem = New TrackingCategory(CType(key, Integer), CType(dt2.Rows(i)("Description"), String))
-                                    SharedObjects.CategoryItemDictionary.Add(CType(key, Integer), newCategoryItem)
+                                    newCategoryItem = New TrackingCategory(key, CType(dt2.Rows(i)("Description"), String))
+                                    SharedObjects.CategoryItemDictionary.Add(key, newCategoryItem)
                                 End If
                             Next
                         End If

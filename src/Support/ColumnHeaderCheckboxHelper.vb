@@ -49,7 +49,7 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
             _gridColumnKeys = New Dictionary(Of String, List(Of String))()
         End If
 
-        Dim gv As GridControl = DirectCast(targetColumn.View, BaseView).GridControl
+        Dim gv As GridControl = targetColumn.View.GridControl
       
         ' Fixed width so that the 19x19 check box fits in the header.
         targetColumn.Width = 40
@@ -57,7 +57,7 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
         checkBox.TabStop = False
         ' Parenting to the grid makes Left and Top relative to the grid, which matches e.Bounds in
         ' the draw handler.
-        checkBox.Parent = CType(gv, Control)
+        checkBox.Parent = gv
         checkBox.Text = String.Empty
         checkBox.Size = New Size(19, 19)
         checkBox.BringToFront()
@@ -97,7 +97,7 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
         End If
 
         ' Must build the key exactly as SetupCheckAllGridColumnHeader does, or the lookup misses.
-        Dim key As String = DirectCast(e.Column.View, BaseView).GridControl.TopLevelControl.Name & DirectCast(e.Column.View, BaseView).GridControl.Name & DirectCast(e.Column.View, BaseView).GridControl.GetHashCode() & e.Column.Name
+        Dim key As String = e.Column.View.GridControl.TopLevelControl.Name & e.Column.View.GridControl.Name & e.Column.View.GridControl.GetHashCode() & e.Column.Name
 
         ' Find the correct check box
         If _checkEditDictionary IsNot Nothing AndAlso _checkEditDictionary.ContainsKey(key) Then
@@ -110,10 +110,10 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
                 checkBoxRect = New Size(checkEditViewInfo.CheckInfo.GlyphRect.Width, checkEditViewInfo.CheckInfo.GlyphRect.Height)
             End Using
             ' Center the check edit in the custom drawn area
-            checkEdit.Left = Convert.ToInt32(e.Bounds.Left + (e.Bounds.Width - checkBoxRect.Width) \ 2) - 2
+            checkEdit.Left = e.Bounds.Left + (e.Bounds.Width - checkBoxRect.Width) \ 2 - 2
             ' Integer division centres the glyph. Left is nudged by a fixed 2 and Top by _offsetY.
             ' Example: Top 0, Height 25, glyph 13, offset 2 gives 0 + 6 - 2 = 4.
-            checkEdit.Top = Convert.ToInt32(e.Bounds.Top + (e.Bounds.Height - checkBoxRect.Height) \ 2) - _offsetY
+            checkEdit.Top = e.Bounds.Top + (e.Bounds.Height - checkBoxRect.Height) \ 2 - _offsetY
         End If
 
     End Sub
