@@ -49,7 +49,7 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
             _gridColumnKeys = New Dictionary(Of String, List(Of String))()
         End If
 
-        Dim gv As GridControl = targetColumn.View.GridControl
+        Dim grid As GridControl = targetColumn.View.GridControl
       
         ' Fixed width so that the 19x19 check box fits in the header.
         targetColumn.Width = 40
@@ -57,7 +57,7 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
         checkBox.TabStop = False
         ' Parenting to the grid makes Left and Top relative to the grid, which matches e.Bounds in
         ' the draw handler.
-        checkBox.Parent = gv
+        checkBox.Parent = grid
         checkBox.Text = String.Empty
         checkBox.Size = New Size(19, 19)
         checkBox.BringToFront()
@@ -65,7 +65,7 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
         ' The key joins the form and grid names, the grid instance and the column name, so open
         ' instances of one form keep their own entries. Only the first CheckEdit registered under a
         ' key is kept.
-        Dim key As String = gv.TopLevelControl.Name & gv.Name & gv.GetHashCode() & targetColumn.Name
+        Dim key As String = grid.TopLevelControl.Name & grid.Name & grid.GetHashCode() & targetColumn.Name
         ' Associate the gridcolumn with the actual check edit
         If Not _checkEditDictionary.ContainsKey(key) Then
             ' Register for the column's custom draw event, once per view
@@ -76,12 +76,12 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
             _checkEditDictionary.Add(key, checkBox)
         End If
 
-        Dim gridkey As String = gv.TopLevelControl.Name & gv.Name & gv.GetHashCode()
+        Dim gridkey As String = grid.TopLevelControl.Name & grid.Name & grid.GetHashCode()
         ' Subscribes to HandleDestroyed once per grid. Later columns on the same grid only add
         ' their key to its list.
         If Not _gridColumnKeys.ContainsKey(gridkey) Then
             ' Register the gs.HandleDisposed event for the disposing the gridcolumn reference from the check edit dictionary
-            AddHandler gv.HandleDestroyed, AddressOf Generic_HandleDestroyed
+            AddHandler grid.HandleDestroyed, AddressOf Generic_HandleDestroyed
             _gridColumnKeys.Add(gridkey, New List(Of String)())
         End If
         ' Add the column to the grid's key list for disposal time
@@ -103,17 +103,17 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
         If _checkEditDictionary IsNot Nothing AndAlso _checkEditDictionary.ContainsKey(key) Then
             ' Track the height & width
             Dim checkEdit As CheckEdit = _checkEditDictionary(key)
-            Dim checkBoxRect As Size
+            Dim checkBoxSize As Size
             Using checkEditViewInfo As CheckEditViewInfo = DirectCast(checkEdit.GetViewInfo(), CheckEditViewInfo)
                 ' Uses the glyph size rather than the control size, so the visible box is what
                 ' gets centred.
-                checkBoxRect = New Size(checkEditViewInfo.CheckInfo.GlyphRect.Width, checkEditViewInfo.CheckInfo.GlyphRect.Height)
+                checkBoxSize = New Size(checkEditViewInfo.CheckInfo.GlyphRect.Width, checkEditViewInfo.CheckInfo.GlyphRect.Height)
             End Using
             ' Center the check edit in the custom drawn area
-            checkEdit.Left = e.Bounds.Left + (e.Bounds.Width - checkBoxRect.Width) \ 2 - 2
+            checkEdit.Left = e.Bounds.Left + (e.Bounds.Width - checkBoxSize.Width) \ 2 - 2
             ' Integer division centres the glyph. Left is nudged by a fixed 2 and Top by _offsetY.
             ' Example: Top 0, Height 25, glyph 13, offset 2 gives 0 + 6 - 2 = 4.
-            checkEdit.Top = e.Bounds.Top + (e.Bounds.Height - checkBoxRect.Height) \ 2 - _offsetY
+            checkEdit.Top = e.Bounds.Top + (e.Bounds.Height - checkBoxSize.Height) \ 2 - _offsetY
         End If
 
     End Sub
@@ -122,19 +122,19 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
     ''' </summary>
     Private Shared Sub Generic_HandleDestroyed(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim gv As GridControl = DirectCast(sender, GridControl)
+        Dim grid As GridControl = DirectCast(sender, GridControl)
 
-        Dim key As String = gv.TopLevelControl.Name & gv.Name & gv.GetHashCode()
+        Dim key As String = grid.TopLevelControl.Name & grid.Name & grid.GetHashCode()
         ' Is this grid one of our santioned keys?
         If _gridColumnKeys.ContainsKey(key) Then
 
             ' Reset the grid's views so our custom drawing doesn't happen again
-            For Each view As BaseView In gv.Views
+            For Each view As BaseView In grid.Views
                 If TypeOf view Is GridView Then RemoveHandler DirectCast(view, GridView).CustomDrawColumnHeader, AddressOf Generic_CustomDrawColumnHeader
             Next
 
             ' Unhook our event so we don't get called again when the view is destroyed twice.
-            RemoveHandler gv.HandleDestroyed, AddressOf Generic_HandleDestroyed
+            RemoveHandler grid.HandleDestroyed, AddressOf Generic_HandleDestroyed
 
             If _gridColumnKeys.ContainsKey(key) Then
                 ' Copies the keys first so the entries can be removed without iterating the live
@@ -144,9 +144,9 @@ Public NotInheritable Class ColumnHeaderCheckboxHelper
                     columnKeys.Add(colKey)
                 Next
                 ' Set the column reference to null
-                For Each key2 As String In columnKeys
-                    If _checkEditDictionary.ContainsKey(key2) Then
-                        _checkEditDictionary.Remove(key2)
+                For Each columnKey As String In columnKeys
+                    If _checkEditDictionary.ContainsKey(columnKey) Then
+                        _checkEditDictionary.Remove(columnKey)
                     End If
                 Next
 
