@@ -56,13 +56,13 @@ Namespace Data
                 ' entry also yields "U". Data1 must be integer text, because Integer.Parse throws
                 ' on anything else.
                 If SharedObjects.ExtraDataDictionary.ContainsKey(CStr(_FamilySize)) Then
-                    Dim incomFigure = Integer.Parse(SharedObjects.ExtraDataDictionary(CStr(_FamilySize)).Data1)
+                    Dim incomeFigure = Integer.Parse(SharedObjects.ExtraDataDictionary(CStr(_FamilySize)).Data1)
 
 
                     ' The test is strictly greater than. With a limit of 5000, an income of 5000
                     ' gives "N" and 5001 gives "Y". The value is recomputed on every read, so it
                     ' follows later changes to FamilySize or FamilyMonthlyIncome.
-                    If FamilyMonthlyIncome > incomFigure Then
+                    If FamilyMonthlyIncome > incomeFigure Then
                         Return "Y"
                     End If
                     Return "N"

@@ -175,19 +175,19 @@ Public Class ExtraDataCollections
                 pvDataAccessLayer.BeginTransaction()
 
                 For Each pvItem As KeyValuePair(Of String, ExtraData) In extraDataDictionary
-                    Dim aExtarDataTarget As ExtraData = pvItem.Value
+                    Dim aExtraDataTarget As ExtraData = pvItem.Value
 
                     ' A dirty entry with a negative key that is not marked for deletion matches no
                     ' branch and is left alone.
-                    If aExtarDataTarget.IsDirty Then
-                        If aExtarDataTarget.Delete Then
+                    If aExtraDataTarget.IsDirty Then
+                        If aExtraDataTarget.Delete Then
                             ' An entry marked for deletion but never stored (key 0) has no row to
                             ' remove, so it is skipped.
-                            If aExtarDataTarget.ExtrasDataIdPk <> 0 Then DeleteExtarData(aExtarDataTarget, pvDataAccessLayer)
-                        ElseIf aExtarDataTarget.ExtrasDataIdPk = 0 Then
-                            SaveExtraData(aExtarDataTarget, pvDataAccessLayer)
-                        ElseIf aExtarDataTarget.ExtrasDataIdPk > 0 AndAlso aExtarDataTarget.IsDirty Then
-                            UpdateExtraData(aExtarDataTarget, pvDataAccessLayer)
+                            If aExtraDataTarget.ExtrasDataIdPk <> 0 Then DeleteExtraData(aExtraDataTarget, pvDataAccessLayer)
+                        ElseIf aExtraDataTarget.ExtrasDataIdPk = 0 Then
+                            SaveExtraData(aExtraDataTarget, pvDataAccessLayer)
+                        ElseIf aExtraDataTarget.ExtrasDataIdPk > 0 AndAlso aExtraDataTarget.IsDirty Then
+                            UpdateExtraData(aExtraDataTarget, pvDataAccessLayer)
                         End If
                     End If
 
@@ -200,7 +200,7 @@ Public Class ExtraDataCollections
         End Try
     End Sub
 
-    Private Shared Sub DeleteExtarData(ByRef targetData As ExtraData, ByRef objDAL As SqlDataAccessLayer)
+    Private Shared Sub DeleteExtraData(ByRef targetData As ExtraData, ByRef objDAL As SqlDataAccessLayer)
         objDAL.Query = "G_ExtrasData_DeleteRecord"
         ' The same data access layer runs every command in the loop. Clearing stops parameters
         ' from an earlier delete, update or insert from piling onto this one.
