@@ -337,8 +337,8 @@ Public Class ChildRecordCollections
         'NOTE THAT THIS METHOD CANNOT ADD NEW OBJECTS TO THE CDD801ADictionary dictionary because it does not have an amount or payment date
 
         Try
-            'this dictionary takes all the ChildSchoolIDs for each TargetID - PersonID
-            Dim childSchoolIDsPersonIDDict As New Dictionary(Of Integer, List(Of UDFObject))
+            'this dictionary takes all the UDFObjects for each TargetID - PersonID
+            Dim personIDUDFObjectsDict As New Dictionary(Of Integer, List(Of UDFObject))
 
 
             'process the data and create a dictionary of Key = PersonID; Value = List of UDFObject instances for this PersonID
@@ -357,9 +357,9 @@ Public Class ChildRecordCollections
 
                     'don't check if the collection already has an entry, UDF data can be added more than once by accident and
                     'therefore it is possible that two records exist with different child values
-                    If childSchoolIDsPersonIDDict.ContainsKey(udfObject.TargetID) Then
+                    If personIDUDFObjectsDict.ContainsKey(udfObject.TargetID) Then
                         'add it to the list
-                        childSchoolIDsPersonIDDict(udfObject.TargetID).Add(udfObject)
+                        personIDUDFObjectsDict(udfObject.TargetID).Add(udfObject)
                     Else
                         'create a new entry
                         'create the list and add the UDFObject instance to it
@@ -367,16 +367,16 @@ Public Class ChildRecordCollections
                         tempList.Add(udfObject)
 
                         'add it to the dictionary
-                        childSchoolIDsPersonIDDict.Add(udfObject.TargetID, tempList)
+                        personIDUDFObjectsDict.Add(udfObject.TargetID, tempList)
                     End If
                 End If
             Next
 
             'assign the UDFObject values for each child at the school for the target year
-            For Each childSchoolIDsPersonIDs In childSchoolIDsPersonIDDict
+            For Each personIDUDFObjects In personIDUDFObjectsDict
                 ' The filter above guarantees the PersonID key exists, so this indexer cannot
                 ' miss.
-                ProcessUDFAssignments(childSchoolIDsPersonIDs.Value, personIDChildSchoolIDsDict(childSchoolIDsPersonIDs.Key))
+                ProcessUDFAssignments(personIDUDFObjects.Value, personIDChildSchoolIDsDict(personIDUDFObjects.Key))
             Next
         Catch ex As Exception
             Throw
@@ -391,8 +391,8 @@ Public Class ChildRecordCollections
         'NOTE THAT THIS METHOD CANNOT ADD NEW OBJECTS TO THE CDD801ADictionary dictionary because it does not have an amount or payment date
 
         Try
-            'this dictionary takes all the ChildSchoolIDs for each TargetID - accountID
-            Dim childSchoolIDsAccountIDDict As New Dictionary(Of Integer, List(Of UDFObject))
+            'this dictionary takes all the UDFObjects for each TargetID - accountID
+            Dim accountIDUDFObjectsDict As New Dictionary(Of Integer, List(Of UDFObject))
 
 
             'process the data and create a dictionary of Key = accountID; Value = List of UDFObject instances for this accountID
@@ -411,9 +411,9 @@ Public Class ChildRecordCollections
 
                     'don't check if the collection already has an entry, UDF data can be added more than once by accident and
                     'therefore it is possible that two records exist with different child values
-                    If childSchoolIDsAccountIDDict.ContainsKey(udfObject.TargetID) Then
+                    If accountIDUDFObjectsDict.ContainsKey(udfObject.TargetID) Then
                         'add it to the list
-                        childSchoolIDsAccountIDDict(udfObject.TargetID).Add(udfObject)
+                        accountIDUDFObjectsDict(udfObject.TargetID).Add(udfObject)
                     Else
                         'create a new entry
                         'create the list and add the UDFObject instance to it
@@ -421,17 +421,17 @@ Public Class ChildRecordCollections
                         tempList.Add(udfObject)
 
                         'add it to the dictionary
-                        childSchoolIDsAccountIDDict.Add(udfObject.TargetID, tempList)
+                        accountIDUDFObjectsDict.Add(udfObject.TargetID, tempList)
                     End If
                 End If
             Next
 
             'assign the UDFObject values for each account for the target year
-            For Each accountIDChildSchoolIDs In childSchoolIDsAccountIDDict
+            For Each accountIDUDFObjects In accountIDUDFObjectsDict
                 'check that the accountID is in the dictionary
-                If accountIDChildSchoolIDsDict.ContainsKey(accountIDChildSchoolIDs.Key) Then
+                If accountIDChildSchoolIDsDict.ContainsKey(accountIDUDFObjects.Key) Then
                     'use the accountID to get the account's child(ren) at the location
-                    Dim childSchoolIDs As List(Of Integer) = accountIDChildSchoolIDsDict(accountIDChildSchoolIDs.Key)
+                    Dim childSchoolIDs As List(Of Integer) = accountIDChildSchoolIDsDict(accountIDUDFObjects.Key)
                     'these childSchoolIDs are the parent fields for the account
                     'get the account's children from the CDD801ADictionary dictionary
                     Dim tempDict As Dictionary(Of Integer, ChildRecord)
@@ -444,7 +444,7 @@ Public Class ChildRecordCollections
                             For Each KVP As KeyValuePair(Of Integer, ChildRecord) In tempDict
                                 ' Only the record for this account is updated. Other accounts'
                                 ' records for the same ChildSchoolID are left alone.
-                                If KVP.Value.AccountID = accountIDChildSchoolIDs.Key Then SetUDFValue(KVP.Value, accountIDChildSchoolIDs.Value)
+                                If KVP.Value.AccountID = accountIDUDFObjects.Key Then SetUDFValue(KVP.Value, accountIDUDFObjects.Value)
                             Next
                         End If
                     Next
